@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="wAudio.asmx.vb" Class="wAudio" %>
