@@ -251,6 +251,7 @@ Public Class CCommon
             End If
 
             Dim strFilePath As String = ConfigurationManager.AppSettings.Item("SaveRequestResponsePath") & "\RR\" & strRequestResponse & "\" & Date.Today.ToString("yyyy\\MM\\dd\\")
+            strFilePath = strFilePath.Replace("\"c, Path.DirectorySeparatorChar)
 
 
 

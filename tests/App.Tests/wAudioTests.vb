@@ -60,4 +60,20 @@ Public Class wAudioTests
         Assert.Contains(vbTab & "GetFile" & vbTab & "Before returning Response object.", strLog)
     End Sub
 
+    <Fact>
+    Public Sub A_call_saves_its_request_and_response()
+        EmptyRunFolder()
+
+        Dim oResponse As XmlDocument = New wAudio().GetFile(Request("GetFile", "<DocumentKey>DOC-4</DocumentKey><RunMode>Test</RunMode>"))
+
+        Dim strFolder As String = Path.Combine("Run", "Saved", "RR")
+        Dim strDay As String = Path.Combine(Date.Today.ToString("yyyy"), Date.Today.ToString("MM"), Date.Today.ToString("dd"))
+        Dim strRequestFile As String = Assert.Single(Directory.GetFiles(Path.Combine(strFolder, "Request", strDay), "Request_*_wAudio.GetFile.xml"))
+        Dim strResponseFile As String = Assert.Single(Directory.GetFiles(Path.Combine(strFolder, "Response", strDay), "Response_*_wAudio.GetFile.xml"))
+        Assert.Contains("<DocumentKey>DOC-4</DocumentKey>", File.ReadAllText(strRequestFile))
+        Dim oSaved As New XmlDocument
+        oSaved.Load(strResponseFile)
+        Assert.Equal(oResponse.OuterXml, oSaved.OuterXml)
+    End Sub
+
 End Class
