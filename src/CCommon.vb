@@ -630,6 +630,7 @@ Public Class CCommon
                     If arrDatabases.GetUpperBound(0) = 0 Then
                         strDatabaseConnectionString = arrDatabases(0, 1)
                         strDatabaseProvider = arrDatabases(0, 3)
+                        blnFound = True
                     Else
                         If arrDatabases(iObject, 0).ToString = strDatabaseFriendlyName Then
                             strDatabaseConnectionString = arrDatabases(iObject, 1)
@@ -685,6 +686,7 @@ Public Class CCommon
                     If arrDatabases.GetUpperBound(0) = 0 Then
                         strDatabaseConnectionString = arrDatabases(0, 1)
                         strDatabaseProvider = arrDatabases(0, 3)
+                        blnFound = True
                     Else
                         If arrDatabases(iObject, 0).ToString = strDatabaseFriendlyName Then
                             strDatabaseConnectionString = arrDatabases(iObject, 1)
