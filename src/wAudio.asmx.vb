@@ -29,9 +29,9 @@ Imports solraTra.Medical_Surgery_OperativeNote_Test01_BuildingBlocks_AudioFiles.
 ''' ASMX service with four methods. Each takes an XmlDocument request checked against the request
 ''' schema and returns an XmlDocument response checked against the response schema. Exceptions
 ''' inside a method become a response with status 99 instead of leaving the method. An empty status
-''' means success, 1 means the response failed its schema, and 88 comes from GetFiles when no files
-''' were returned. In Live mode AddFiles writes job and audio files to the inbox, and GetFiles reads
-''' files from the outbox and moves them. Test mode only echoes the request.
+''' means success, 1 means the request or the response failed its schema, and 88 comes from
+''' GetFiles when no files were returned. In Live mode AddFiles writes job and audio files to the
+''' inbox, and GetFiles reads files from the outbox and moves them. Test mode only echoes the request.
 ''' </summary>
 <System.Web.Services.WebService(Namespace:="http://service.solratra.org/Service/Medical/Surgery/OperativeNote/Test01/Audio/RR/01/Request/Audio/01/")> _
 <System.Web.Services.WebServiceBinding(ConformsTo:=WsiProfiles.BasicProfile1_1)> _
@@ -195,8 +195,8 @@ Public Class wAudio
         'Function name used for logging
         Const strFunctionName As String = "AddFile"
 
-        ' When F0020_ValidateRequestXML returns False, no response field is filled here. Only the
-        ' response validation below can then add a status and a message.
+        ' When F0020_ValidateRequestXML returns False, only status 1 and its message are filled
+        ' here, and the response validation below can still replace them.
         Try
 
             'Code generated on Tuesday, November 07, 2006
@@ -267,12 +267,16 @@ Public Class wAudio
 
                 End If
 
+            Else
+                m_xResponse.eAudio.eAddFile.eErrorStatus.vString = "1"
+                m_xResponse.eAudio.eAddFile.eErrorMessage.vString = strErrorMessage
             End If
 
             'Validate Response
             strErrorMessage = ""
-            ' strErrorMessage is cleared just above so that only a response schema failure sets
-            ' status 1. A run-mode warning already copied into the response stays there.
+            ' strErrorMessage is cleared just above so that only a response schema failure changes
+            ' the status here. A request failure or a run-mode warning already copied into the
+            ' response stays there.
             m_oCommon.F0020_ValidateResponseXML(m_blnEnableLog, m_oLog, m_xResponse, _
                                         m_strResponseSchemaPath, strModule, strFunctionName, strErrorMessage)
 
@@ -735,6 +739,9 @@ Public Class wAudio
                     Throw New Exception(strErrorMessage)
                 End If
 
+            Else
+                m_xResponse.eAudio.eAddFiles.eErrorStatus.vString = "1"
+                m_xResponse.eAudio.eAddFiles.eErrorMessage.vString = strErrorMessage
             End If
 
 
@@ -907,6 +914,9 @@ Public Class wAudio
 
                 End If
 
+            Else
+                m_xResponse.eAudio.eGetFile.eErrorStatus.vString = "1"
+                m_xResponse.eAudio.eGetFile.eErrorMessage.vString = strErrorMessage
             End If
 
             'Validate Response
@@ -1376,6 +1386,9 @@ Public Class wAudio
                     Throw New Exception(strErrorMessage)
                 End If
 
+            Else
+                m_xResponse.eAudio.eGetFiles.eErrorStatus.vString = "1"
+                m_xResponse.eAudio.eGetFiles.eErrorMessage.vString = strErrorMessage
             End If
 
 

@@ -41,12 +41,18 @@ Public Class wAudioTests
         If strMethod.EndsWith("s") Then Assert.Equal("20", Field(oResponse, strMethod, "Query/Response/GetRecords"))
     End Sub
 
-    <Fact>
-    Public Sub A_request_that_breaks_the_schema_gives_status_1()
-        Dim oResponse As XmlDocument = New wAudio().AddFile(Request("AddFile", "<DocumentKey>DOC-1</DocumentKey><Colour>red</Colour>"))
+    <Theory>
+    <InlineData("AddFile")>
+    <InlineData("AddFiles")>
+    <InlineData("GetFile")>
+    <InlineData("GetFiles")>
+    Public Sub A_request_that_breaks_the_schema_gives_status_1_and_its_reason(ByVal strMethod As String)
+        Dim oResponse As XmlDocument = CallByName(New wAudio(), strMethod, CallType.Method,
+            Request(strMethod, "<DocumentKey>DOC-1</DocumentKey><Colour>red</Colour>"))
 
-        Assert.Equal("1", Field(oResponse, "AddFile", "ErrorStatus"))
-        Assert.StartsWith("Response XML is not valid against Schema.", Field(oResponse, "AddFile", "ErrorMessage"))
+        Assert.Equal("1", Field(oResponse, strMethod, "ErrorStatus"))
+        Assert.StartsWith("Request XML is not valid against Schema.", Field(oResponse, strMethod, "ErrorMessage"))
+        Assert.Contains("Colour", Field(oResponse, strMethod, "ErrorMessage"))
     End Sub
 
     <Fact>
