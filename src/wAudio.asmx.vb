@@ -137,7 +137,7 @@ Public Class wAudio
     Dim m_strLogArchive As String = ""
 #Region " Standard Code for Dispose and WriteToLog "
     'Standard Code for Dispose and WriteToLog
-    Public Sub Dispose()
+    Public Overloads Sub Dispose()
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
@@ -145,12 +145,13 @@ Public Class wAudio
     ''' <summary>
     ''' The flag makes a second call do nothing, so the log is closed and released only once.
     ''' </summary>
-    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If Not Me.m_blnIsDisposed Then
-            m_oLog.CloseLog()
+            If m_blnEnableLog Then m_oLog.CloseLog()
             m_oLog = Nothing
         End If
         Me.m_blnIsDisposed = True
+        MyBase.Dispose(disposing)
     End Sub
 
     Private Sub WriteToLog(ByVal strModuleName As String, _
