@@ -79,8 +79,9 @@ Public Class CCommon
             End If
 
             'Maximum number of records that can be retrieved in a GetData call.
+            'A missing setting is Nothing, whose ToString throws, so it falls back to 20 as well.
             Try
-                lintGetRecords = ConfigurationManager.AppSettings.Item("GetRecords")
+                lintGetRecords = ConfigurationManager.AppSettings.Item("GetRecords").ToString
             Catch ex As Exception
                 lintGetRecords = 20
             End Try
@@ -426,7 +427,7 @@ Public Class CCommon
                 GetSQL(strDynamicQuery, strSeedName2, strValue2, strType2, strConjunction2, strTypeConjunction2, strDatabaseProvider, iSeedDataType, strErrorMessage)
 
                 strDynamicQuery &= " " & strConjunction2 & " "
-                blnSeedProvided = False
+                blnSeedProvided = True
 
             Else
                 strErrorMessage = "SeedName " & strSeedName2 & " is not a valid seed for this query."
