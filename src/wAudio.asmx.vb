@@ -180,9 +180,8 @@ Public Class wAudio
         Dim strFileKey As String = ""
         Dim strFile As String = ""
         Dim strRunMode As String = ""
-        ' Despite its prefix this holds text, and its empty value is what goes out as eErrorStatus
-        ' on success.
-        Dim intErrorStatus As String = ""
+        ' Its empty value is what goes out as eErrorStatus on success.
+        Dim strErrorStatus As String = ""
         Dim strErrorMessage As String = ""
 
 
@@ -250,7 +249,7 @@ Public Class wAudio
                             .eMedicalRecordsNumber.vString = strMedicalRecordsNumber
                             .eFileKey.vString = strFileKey
                             .eRunMode.vString = strRunMode
-                            .eErrorStatus.vString = intErrorStatus
+                            .eErrorStatus.vString = strErrorStatus
                             .eErrorMessage.vString = strErrorMessage
                         End With
 
@@ -261,7 +260,7 @@ Public Class wAudio
                             .eMedicalRecordsNumber.vString = strMedicalRecordsNumber
                             .eFileKey.vString = strFileKey
                             .eRunMode.vString = strRunMode
-                            .eErrorStatus.vString = intErrorStatus
+                            .eErrorStatus.vString = strErrorStatus
                             .eErrorMessage.vString = strErrorMessage
                         End With
                     End If
@@ -840,7 +839,7 @@ Public Class wAudio
         Dim strFileKey As String = ""
         Dim strFile As String = ""
         Dim strRunMode As String = ""
-        Dim intErrorStatus As String = ""
+        Dim strErrorStatus As String = ""
         Dim strErrorMessage As String = ""
 
 
@@ -896,7 +895,7 @@ Public Class wAudio
                             .eFileKey.vString = strFileKey
                             .eFile.vString = strFile
                             .eRunMode.vString = strRunMode
-                            .eErrorStatus.vString = intErrorStatus
+                            .eErrorStatus.vString = strErrorStatus
                             .eErrorMessage.vString = strErrorMessage
                         End With
 
@@ -908,7 +907,7 @@ Public Class wAudio
                             .eFileKey.vString = strFileKey
                             .eFile.vString = strFile
                             .eRunMode.vString = strRunMode
-                            .eErrorStatus.vString = intErrorStatus
+                            .eErrorStatus.vString = strErrorStatus
                             .eErrorMessage.vString = strErrorMessage
                         End With
                     End If
