@@ -836,7 +836,7 @@ Public Class CCommon
                     indx = indx + 1
                     word = word & char1
                     If ((indx <= (intLen + 1)) And (char1 = "'")) Then
-                        word = word & CStr(char1)
+                        word = word & char1
                     End If
                 Loop Until indx > intLen
                 str = word

@@ -122,8 +122,8 @@ Public Class wAudio
         ' spaces allowed. Any other text throws FormatException.
         m_bMove = Convert.ToBoolean(System.Configuration.ConfigurationManager.AppSettings("Move").ToString)
         ' Here Convert.ToBoolean gets the setting itself, so a missing Archive key gives False
-        ' rather than an error. The result goes through ToString and back to Boolean.
-        m_bArchive = Convert.ToBoolean(System.Configuration.ConfigurationManager.AppSettings("Archive")).ToString
+        ' rather than an error.
+        m_bArchive = Convert.ToBoolean(System.Configuration.ConfigurationManager.AppSettings("Archive"))
         ' A missing key converts to 0 and is stored as "0", which turns archive cleanup off.
         ' Values outside -32768 to 32767 throw OverflowException, and non-numbers throw
         ' FormatException. Example: "30" is stored as "30".
@@ -428,7 +428,7 @@ Public Class wAudio
                         strAudioFiles = .eAudioFiles.AnyXMLNode.OuterXml
                         ' This key names the saved job XML file and is checked as a path part
                         ' before saving.
-                        strAudioFilesKey = CStr(.eAudioFiles.aKey)
+                        strAudioFilesKey = .eAudioFiles.aKey
                         strAudioFilesNamespace = .eAudioFilesNamespace.vString
                         strRunMode = .eRunMode.vString
 
@@ -1223,7 +1223,7 @@ Public Class wAudio
 
                             WriteToLog(strModule, strFunctionName, "Archive :" & m_bArchive.ToString, "Info")
                             WriteToLog(strModule, strFunctionName, "Move :" & m_bMove.ToString, "Info")
-                            WriteToLog(strModule, strFunctionName, "ArchiveCleanUpDays :" & m_strArchiveCleanUpDays.ToString, "Info")
+                            WriteToLog(strModule, strFunctionName, "ArchiveCleanUpDays :" & m_strArchiveCleanUpDays, "Info")
                             ' The same list object is given to both the move call and the archive
                             ' call, so the archive log loop also repeats anything the move left in
                             ' it.
