@@ -96,13 +96,13 @@ Public Class CCommon
                 oLog.RaiseError = False
                 oLog.OpenLog(strModuleName)
 
-                oLog.WriteToLog(strModuleName, "New", "RunMode: " & strRunMode_Server, "info", "10 %", 0, 1, "", "", "", "", "", "")
-                oLog.WriteToLog(strModuleName, "New", "blnVerboseErrorMessages: " & blnVerboseErrorMessages.ToString, "info", "10 %", 0, 1, "", "", "", "", "", "")
-                oLog.WriteToLog(strModuleName, "New", "strRequestSchemaPath: " & strRequestSchemaPath, "info", "10 %", 0, 1, "", "", "", "", "", "")
-                oLog.WriteToLog(strModuleName, "New", "strResponseSchemaPath: " & strResponseSchemaPath, "info", "10 %", 0, 1, "", "", "", "", "", "")
-                oLog.WriteToLog(strModuleName, "New", "m_blnSaveRequestResponse: " & m_blnSaveRequestResponse.ToString, "info", "10 %", 0, 1, "", "", "", "", "", "")
-                oLog.WriteToLog(strModuleName, "New", "lintGetRecords: " & lintGetRecords.ToString, "info", "10 %", 0, 1, "", "", "", "", "", "")
-                oLog.WriteToLog(strModuleName, "New", "intDatabaseNumber: " & 0, "info", "10 %", 0, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "RunMode: " & strRunMode_Server, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "blnVerboseErrorMessages: " & blnVerboseErrorMessages.ToString, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "strRequestSchemaPath: " & strRequestSchemaPath, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "strResponseSchemaPath: " & strResponseSchemaPath, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "m_blnSaveRequestResponse: " & m_blnSaveRequestResponse.ToString, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "lintGetRecords: " & lintGetRecords.ToString, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
+                oLog.WriteToLog(strModuleName, "New", "intDatabaseNumber: " & 0, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
             End If
 
             Return True
@@ -144,9 +144,9 @@ Public Class CCommon
                 Try
                     strXMLFilePath = GenerateSaveXMLFileName(xmlFileType.Request, strModuleName & "." & strFunctionName)
                     xmlRequestDocument.Save(strXMLFilePath)
-                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, "Request XML is saved at " & strXMLFilePath, "info", "10 %", 0, 1, "", "", "", "", "", "")
+                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, "Request XML is saved at " & strXMLFilePath, "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
                 Catch ex As Exception
-                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, ex.Message, "error", "10 %", 0, 1, "", "", "", "", "", "")
+                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, ex.Message, "error", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
                 Finally
                     xmlRequestDocument = Nothing
                 End Try
@@ -157,7 +157,7 @@ Public Class CCommon
                 If objRequest.LoadXML(xmlRequest.InnerXml, False) = False Then
 
                     strErrorMessage = "Request XML could not be loaded."
-                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, strErrorMessage, "warn", "10 %", 0, 1, "", "", "", "", "", "")
+                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, strErrorMessage, "warn", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
                     Return False
                 End If
 
@@ -165,7 +165,7 @@ Public Class CCommon
 
             If strErrorMessage.Length = 0 Then 'checks if there is any problem with input XML file
 
-                If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, "After Loading Request Xml into Request object.", "info", "10 %", 0, 1, "", "", "", "", "", "")
+                If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, "After Loading Request Xml into Request object.", "info", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
 
                 Dim objValidationResult As XmlSchemaException = objRequest.Validate(strRequestSchemaPath, False)
 
@@ -174,7 +174,7 @@ Public Class CCommon
                     If Not objValidationResult.Message.Contains("Success") Then
 
                         strErrorMessage = "Request XML is not valid against Schema. Reason: " & objValidationResult.Message
-                        If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, strErrorMessage, "error", "10 %", 0, 1, "", "", "", "", "", "")
+                        If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName, strErrorMessage, "error", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
                         Return False
                     End If
                 End If
@@ -200,7 +200,7 @@ Public Class CCommon
                 If Not objValidationResult.Message.Contains("Success") Then
 
                     strErrorMessage = "Response XML is not valid against Schema. Reason: " & objValidationResult.Message
-                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName_Local, strErrorMessage, "error", "10 %", 0, 1, "", "", "", "", "", "")
+                    If blnEnableLog Then objLog.WriteToLog(strModuleName, strFunctionName_Local, strErrorMessage, "error", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
                     Return False
                 End If
 
@@ -226,7 +226,7 @@ Public Class CCommon
 
                     objResponse.Save(strXMLFilePath)
                 Catch ex As Exception
-                    If blnEnableLog Then objLog.WriteToLog(strModuleName, "SaveResponseXML", "Response Xml is saved at " & strXMLFilePath, "error", "10 %", 0, 1, "", "", "", "", "", "")
+                    If blnEnableLog Then objLog.WriteToLog(strModuleName, "SaveResponseXML", "Response Xml is saved at " & strXMLFilePath, "error", "10 %", solraTra.Logger.Core.cLog.LogOptions.None, 1, "", "", "", "", "", "")
                 End Try
             End If
 
