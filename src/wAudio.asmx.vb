@@ -593,12 +593,12 @@ Public Class wAudio
 
                         '---------------------------------------------
                         If Not oJob Is Nothing AndAlso intAudioFilesCount > 0 Then
-                            For Each xAudioFiles As solraTra.Medical_Surgery_OperativeNote_Test01_BuildingBlocks_Job.v01.xAudioFilesAudioFile In oJob.eAudioFiles.eAudioFileCol
+                            For Each xAudioFile As solraTra.Medical_Surgery_OperativeNote_Test01_BuildingBlocks_Job.v01.xAudioFilesAudioFile In oJob.eAudioFiles.eAudioFileCol
                                 Dim strSrcFilePath As String = ""
                                 ' IDs are checked one by one inside the loop, so a bad ID in a
                                 ' later entry stops the job after the earlier audio files were
                                 ' saved.
-                                If Not IsPlainPathSegment(xAudioFiles.eID.vString) Then
+                                If Not IsPlainPathSegment(xAudioFile.eID.vString) Then
                                     strErrorMessage = "Cannot Create Directory. Error: Audio File ID is not a valid file name."
                                     WriteToLog(strModule, strFunctionName, strErrorMessage, "Error")
                                     Throw New Exception(strErrorMessage)
@@ -607,7 +607,7 @@ Public Class wAudio
                                     ' Each audio file goes into the document-key folder as its ID
                                     ' plus ".wav". Two entries with the same ID in one job
                                     ' therefore resolve to the same path.
-                                    strSrcFilePath = m_oCoreAudio.CreateDirectory(m_strInboxRemote, strDocumentKey, xAudioFiles.eID.vString & ".wav")
+                                    strSrcFilePath = m_oCoreAudio.CreateDirectory(m_strInboxRemote, strDocumentKey, xAudioFile.eID.vString & ".wav")
                                 Catch ex As Exception
                                     ' strSrcFilePath is still empty here when CreateDirectory
                                     ' threw, so the message shows an empty path.
@@ -618,7 +618,7 @@ Public Class wAudio
 
                                 ' eFile holds the audio as base64 text, which
                                 ' SaveBase64AsAudioFile decodes and writes to the path above.
-                                Dim strBase64 As String = xAudioFiles.eFile.vString
+                                Dim strBase64 As String = xAudioFile.eFile.vString
                                 Try
                                     m_oCoreAudio.SaveBase64AsAudioFile(strBase64, strSrcFilePath)
                                     WriteToLog(strModule, strFunctionName, "Audio Save Path :" & strSrcFilePath, "Info")
